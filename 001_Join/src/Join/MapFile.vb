@@ -46,7 +46,7 @@ Public Class MapFile
                 If LoadData.IndexOf(vbTab) < 0 Then Throw New ApplicationException("行にタブが見つかりません" & vbTab _
                     & "行:" & LineCount)
                 'データのロード
-                Dim LoadDatas() As String = LoadData.Split(vbTab, 2)
+                Dim LoadDatas() As String = LoadData.Split(vbTab.ToCharArray, 2)
                 ' The split keeps at most two parts, so tabs after the first stay in the file
                 ' name; the tab check above guarantees both parts exist.
                 Dim LoadAddress As String = LoadDatas(0)
