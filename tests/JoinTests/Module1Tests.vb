@@ -26,8 +26,11 @@ Public Class Module1Tests
         Directory.CreateDirectory(Path.Combine(Dir, "map"))
         File.WriteAllBytes(Path.Combine(Dir, "map", "b.bin"), New Byte() {3})
         File.WriteAllText(Path.Combine(Dir, "map", "m.txt"), "0" & vbTab & "b.bin" & vbLf & "0xC01" & vbTab & "b.bin" & vbLf)
-        Dim Printed As String = Run("", "-o", "out.bin", Path.Combine("map", "m.txt"))
-        Assert.Equal(Dir & Environment.NewLine, Printed)
+        ' A piece that another program holds open for reading alone is only read.
+        Using Reader As FileStream = File.OpenRead(Path.Combine(Dir, "map", "b.bin"))
+            Dim Printed As String = Run("", "-o", "out.bin", Path.Combine("map", "m.txt"))
+            Assert.Equal(Dir & Environment.NewLine, Printed)
+        End Using
         Dim Expected(3073) As Byte
         Expected(0) = 3
         Expected(3073) = 3

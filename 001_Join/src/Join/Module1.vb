@@ -103,7 +103,7 @@ Module Module1
                     Throw New ApplicationException("ファイルサイズが大きすぎます")
                 End If
                 'ファイルのロード
-                sr = New System.IO.FileStream(MapFile.List(i).FileName, System.IO.FileMode.Open)
+                sr = New System.IO.FileStream(MapFile.List(i).FileName, System.IO.FileMode.Open, System.IO.FileAccess.Read)
                 Try
                     Dim LoadedSize As Integer
                     Do While True
