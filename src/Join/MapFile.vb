@@ -57,7 +57,7 @@ Public Class MapFile
                     ' means hex, so "0x100" gives 256.
                     If LoadAddress.Length >= 3 AndAlso LoadAddress.ToLower.StartsWith("0x") Then
                         Try
-                            NowAddress = Convert.ToInt64((LoadAddress.Substring(2)), 16)
+                            NowAddress = Convert.ToInt64(LoadAddress.Substring(2), 16)
                         Catch ex As Exception
                             Throw New ApplicationException("アドレスは数字で書かなければなりません" & vbTab _
                                                            & "行:" & LineCount)
